@@ -4,7 +4,7 @@ Imports System.Web.UI
 Imports System.Web.UI.Page
 Imports Cylaza.Sysatro.CAS.Core
 
-Partial Class LR_LabResultHomeMaster
+Partial Public Class LR_LabResultHomeMaster
     Inherits System.Web.UI.MasterPage
 
     Protected WithEvents Masterhead As System.Web.UI.WebControls.ContentPlaceHolder
