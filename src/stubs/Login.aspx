@@ -1,1 +1,1 @@
-<%@ Page Language="C#" Inherits="stubs_Login" %>
+<%@ Page Language="C#" AutoEventWireup="false" Inherits="stubs_Login" %>
