@@ -5,12 +5,13 @@ set -e
 cd "$(dirname "$0")"
 ROOT=$PWD RUN=$PWD/.run
 mkdir -p "$RUN"
-if ! command -v fastcgi-mono-server4 nginx psql >/dev/null || [ ! -e /usr/lib/mono/4.5/System.Web.Extensions.dll ]; then
-  apt-get update -q && DEBIAN_FRONTEND=noninteractive apt-get install -y -q mono-fastcgi-server4 nginx-light postgresql libmono-system-web-extensions4.0-cil curl
+PKGS="mono-fastcgi-server4 nginx-light postgresql libmono-system-web-extensions4.0-cil curl"
+if ! dpkg -s $PKGS >/dev/null 2>&1; then
+  apt-get update -q && DEBIAN_FRONTEND=noninteractive apt-get install -y -q $PKGS
 fi
 (cd src && npm install --no-audit --no-fund --silent)
 dotnet build src/App.vbproj -nologo -v q
-for p in "$RUN"/*.pid; do [ -e "$p" ] && kill "$(cat "$p")" 2>/dev/null; rm -f "$p"; done
+kill $(cat "$RUN"/*.pid 2>/dev/null) 2>/dev/null || true; rm -f "$RUN"/*.pid
 service postgresql start
 su postgres -c "psql -q" <<'SQL'
 DO $$ BEGIN CREATE ROLE cas LOGIN PASSWORD 'cas'; EXCEPTION WHEN duplicate_object THEN NULL; END $$;
