@@ -327,13 +327,14 @@ Partial Public Class LR_LabResultHomeMaster
             Next
             If currentgroup > 0 Then
                 strMenuHtml.AppendLine("</article>")
+                strMenuHtml.AppendLine("</div>")
             End If
             If (dt.Rows.Count > 0) Then
                 ' When there are no rows, the loop adds nothing and a no-rights message is shown
                 ' instead.
                 menuContainer.InnerHtml = strMenuHtml.ToString
             Else
-                menuContainer.InnerHtml = "<div style='margin-top:10px;padding-left:10px;font-size:12px;'>There is no menu available for you. You have no rights !<div>"
+                menuContainer.InnerHtml = "<div style='margin-top:10px;padding-left:10px;font-size:12px;'>There is no menu available for you. You have no rights !</div>"
             End If
 
 
