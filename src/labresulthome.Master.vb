@@ -387,6 +387,7 @@ Partial Public Class LR_LabResultHomeMaster
                     strMenuHtml.AppendLine("<li><a href='" & Url & "'  id='" & row("MenuId") & "' data-index='" & IndexVal & "'>" & Mid(row("MenuName").ToString, 1, 38) & "</a></li>")
                     IndexVal = IndexVal + 1
                 Next
+                strMenuHtml.AppendLine("</ul>")
                 ' When the user has no top-menu rows, DivTopMenu keeps its markup content.
                 DivTopMenu.InnerHtml = strMenuHtml.ToString
             End If
