@@ -58,7 +58,6 @@ Partial Public Class LR_LabResultHomeMaster
                     Dim dr() As DataRow = MCounters.Select("[OU_CODE]='" & strOutletCode.Trim & "'")
                     If (IsNothing(dr) = False) Then
                         If dr.Count > 0 Then
-                            Dim Mcode As String = dr(0).Item("LBC_COUNTER").ToString
                             Session("CounterCode") = dr(0).Item("LBC_COUNTER").ToString
                         Else
                             ' The error shows only when counters exist but none belongs to the
@@ -74,8 +73,7 @@ Partial Public Class LR_LabResultHomeMaster
         ' The defaults are set only on the first request, so dates the user entered survive
         ' postbacks.
         If Not Page.IsPostBack Then
-            Dim lblb As New LabResultBLL
-            Dim Backdays As Integer = lblb.GetLabBackdaysParameter(Session("HoCode"))
+            Dim Backdays As Integer = objLabBLL.GetLabBackdaysParameter(Session("HoCode"))
             ' With a back-days parameter of 7 on 15/03/2024, this gives 08/03/2024. The invariant
             ' culture keeps the slashes whatever the server culture is.
             txtFdate.Value = DateTime.Now.AddDays(-Backdays).ToString("dd/MM/yyyy", System.Globalization.CultureInfo.InvariantCulture)
@@ -203,10 +201,9 @@ Partial Public Class LR_LabResultHomeMaster
                         str = dt.Rows(0)("MultiAddress4")
                     End If
                 End If
-                Dim arr() As Char = New Char() {","}
                 ' Trim runs before TrimEnd. For example, "A, " becomes "A," and then "A", so a
                 ' trailing empty part leaves no comma.
-                lblHospitalAddress.InnerText = str.Trim.TrimEnd(arr)
+                lblHospitalAddress.InnerText = str.Trim.TrimEnd(","c)
 
             End If
         End If
