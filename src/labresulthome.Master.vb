@@ -131,7 +131,7 @@ Partial Public Class LR_LabResultHomeMaster
         Dim objCriteria As New Criteria
         'Get the Hospital Information
         objHosDto = objHosBLL.Retrieve(objCriteria)(0)
-        CType(alert1, Alerts).PingInterval = objHosDto.UserLoginValidityIntervel
+        alert1.PingInterval = objHosDto.UserLoginValidityIntervel
         If objHosDto.CentralHospital = False Then
             lblHospital.InnerText = objHosDto.HospitalName
 
@@ -335,7 +335,7 @@ Partial Public Class LR_LabResultHomeMaster
             End If
 
 
-            CType(ToolBar1, UIComponents_ToolBar).ToolButtonList = _menuToolButtonList
+            ToolBar1.ToolButtonList = _menuToolButtonList
             ' The function returns True on success and False after an exception has been logged.
             IsError = True
         Catch ex As Exception
