@@ -244,7 +244,7 @@ Partial Public Class LR_LabResultHomeMaster
 
         Dim Url As String = ""
         Dim _menuToolButtonList As New List(Of ToolBarButton)
-        Dim IsError As Boolean
+        Dim IsSuccess As Boolean
 
 
         Try
@@ -337,16 +337,16 @@ Partial Public Class LR_LabResultHomeMaster
 
             ToolBar1.ToolButtonList = _menuToolButtonList
             ' The function returns True on success and False after an exception has been logged.
-            IsError = True
+            IsSuccess = True
         Catch ex As Exception
             Dim objGen As New GenFunction
             ' The exception is logged and not rethrown, so the page still renders without the
             ' menu.
             objGen.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod.Name & " , Exception: " & ex.Message & " Exception Path : " & Current.Request.RawUrl, ex, "", "")
-            IsError = False
+            IsSuccess = False
         End Try
 
-        Return IsError
+        Return IsSuccess
     End Function
     Private Sub RunScript(ByVal Script As String, Optional ByVal addScriptTag As Boolean = False)
         If addScriptTag Then
